@@ -1,0 +1,14 @@
+Imports Foxtable
+
+Partial Public Module UserCode
+    Public Sub AxtR3ebrhxVvCtORu(ByVal e As Foxtable.ControlEventArgs)
+        '参数e中包含以下常用属性:
+        'e.Form - 事件发生时所在的窗体
+        '功能说明:物料校验添加按钮
+        '请将要执行的相关代码写在下面
+        Forms("物料校验添加").Show()
+
+
+    End Sub
+
+End Module
