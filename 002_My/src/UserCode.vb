@@ -3,6 +3,16 @@ Option Compare Text
 Imports Foxtable
 
 Public Module UserCode
+    ' The account set of the first K3CloudZT row, which 综合查询 reads from these Vars.
+    Public Sub AfterOpenProject()
+        Dim dr = OO_00oOO.DataTables("K3CloudZT").Find("")
+        If dr IsNot Nothing Then
+            OO_00oOO.Vars("K3CloudZTID") = dr("K3CloudZTID")
+            OO_00oOO.Vars("K3CloudUSERNAME") = dr("K3CloudUSERNAME")
+            OO_00oOO.Vars("K3CloudMM") = dr("K3CloudMM")
+        End If
+    End Sub
+
     Public Sub MainTableChanged()
         ' Option Compare Text makes these name checks case-insensitive; a main table not named
         ' here opens no form.
