@@ -10,6 +10,8 @@ Imports System.IO
 Imports System.Runtime.InteropServices.Marshal
 
 Public Module UserCode
+    ' The K3 Cloud WebAPI base address: the setting K3CLOUD_URL, else the company server.
+    Private ReadOnly K3CloudUrl As String = If(Environment.GetEnvironmentVariable("K3CLOUD_URL"), "http://10.200.8.1/k3cloud/")
 
     Public Function AQoq3GVaWcC9nwqqC(Args() As Object) As Object
         Dim funcName As String = Args(0)
@@ -30,7 +32,7 @@ Public Module UserCode
         Try
 
             System.GC.Collect()
-            Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
+            Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
             Dim responseStream As Stream
             Dim responseData As String
             Dim reqStream As System.IO.Stream
@@ -79,7 +81,7 @@ Public Module UserCode
                     dataContent("Limit") = 0
                     Data2("data") = dataContent
                     System.GC.Collect()
-                    Dim myReq2 As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.ExecuteBillQuery.common.kdsvc")
+                    Dim myReq2 As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.ExecuteBillQuery.common.kdsvc")
                     Dim responseStream2 As Stream
                     Dim responseData2 As String
                     Dim reqStream2 As System.IO.Stream
@@ -211,7 +213,7 @@ Public Module UserCode
         Dim aa As Object
         Dim value2 As String = Args(1)
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Audit.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Audit.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -249,7 +251,7 @@ Public Module UserCode
         Dim aa As Object
         Dim value2 As String = Args(1)
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Save.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Save.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -291,7 +293,7 @@ Public Module UserCode
         dataContent.Add(2052)
         Data("parameters") = dataContent
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -404,7 +406,7 @@ Public Module UserCode
         Dim aa As Object
         Dim value2 As String = Args(1)
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Submit.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Submit.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -443,7 +445,7 @@ Public Module UserCode
         Dim aa As Object
         Dim value2 As String = Args(1)
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Push.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.Push.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -498,7 +500,7 @@ Public Module UserCode
         dataContent.Add(2052)
         Data("parameters") = dataContent
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -799,7 +801,7 @@ Public Module UserCode
         dataContent.Add(2052)
         Data("parameters") = dataContent
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -892,7 +894,7 @@ Public Module UserCode
         Dim aa As Object
         Dim value2 As String = Args(1)
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.unAudit.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.unAudit.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
@@ -950,7 +952,7 @@ Public Module UserCode
 
         System.GC.Collect()
 
-        myReq = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
+        myReq = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
         myReq.Method = "POST"
         myReq.ContentType = "application/json;charset=UTF-8"
         myReq.KeepAlive = True
@@ -1081,7 +1083,7 @@ Public Module UserCode
 
         System.GC.Collect()
 
-        myReq = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
+        myReq = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.AuthService.ValidateUser.common.kdsvc")
         myReq.Method = "POST"
         myReq.ContentType = "application/json;charset=UTF-8"
         myReq.KeepAlive = True
@@ -1273,7 +1275,7 @@ Public Module UserCode
         Dim aa As Object
         Dim value2 As String = Args(1)
         System.GC.Collect()
-        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create("http://10.200.8.1/k3cloud/Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.BatchSave.common.kdsvc")
+        Dim myReq As System.Net.HttpWebRequest = System.Net.WebRequest.Create(K3CloudUrl & "Kingdee.BOS.WebApi.ServicesStub.DynamicFormService.BatchSave.common.kdsvc")
         Dim responseStream As Stream
         Dim responseData As String
         Dim reqStream As System.IO.Stream
