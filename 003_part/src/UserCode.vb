@@ -834,10 +834,10 @@ Public Module UserCode
 
             status = jo("LoginResultType")
             If status = 1 Then
-                Dim SaleOrderEntryItem As String = Functions.Execute("K3_XSDD_ZBJSON", {"2022-07-19 00:00:00", 380.00, "21201231001", "126", "Q0014", "Q1192", "HT126000063", "abc-ceshi-719001"})
+                Dim SaleOrderEntryItem As String = Functions.Execute("K3_XSDD_ZBJSON", {"21201231001", "126", "Q0014", "Q1192", "HT126000063", "abc-ceshi-719001", "", "", "", "", "", "", "", "", "", "", ""})
                 Dim orderObject As JObject = JObject.Parse(SaleOrderEntryItem)
                 '销售订单明细行
-                Dim SaleOrderEntryItem3 As String = Functions.Execute("K3_XSDD_MXJSON", {"002", "Pcs", 1, 380.00, 13, "2022-07-19 10:15:30", "126", "abc-ceshi-物料-719001"})
+                Dim SaleOrderEntryItem3 As String = Functions.Execute("K3_XSDD_MXJSON", {"002", 1, 380.00, 13, "", "abc-ceshi-物料-719001"})
                 Dim Jobject2 As JObject = JObject.Parse(SaleOrderEntryItem3)
 
                 '赋值子表单行到JSON结构中
