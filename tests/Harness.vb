@@ -14,24 +14,31 @@ Public Module Harness
     Public Window As MainWindow
     Private ReadOnly Started As New Lazy(Of Control)(AddressOf Start)
 
-    ''' <summary>Runs action on the UI thread and returns what it wrote to Output.</summary>
-    Public Function Ui(action As Action) As String
+    ''' <summary>Runs action on the UI thread.</summary>
+    Public Sub Ui(action As Action)
         Dim host = Started.Value
         Dim failure As Exception = Nothing
-        Dim written As New StringWriter()
         host.Invoke(Sub()
-                        Dim console0 = Console.Out
-                        Console.SetOut(written)
                         Try
                             action()
                         Catch ex As Exception
                             failure = ex
-                        Finally
-                            Console.SetOut(console0)
                         End Try
                     End Sub)
         If failure IsNot Nothing Then ExceptionDispatchInfo.Capture(failure).Throw()
-        Return written.ToString()
+    End Sub
+
+    ''' <summary>Runs action on the UI thread and returns what it wrote to Output.</summary>
+    Public Function Written(action As Action) As String
+        Dim output As New StringWriter()
+        Dim console0 = Console.Out
+        Console.SetOut(output)
+        Try
+            Ui(action)
+        Finally
+            Console.SetOut(console0)
+        End Try
+        Return output.ToString()
     End Function
 
     ''' <summary>Raises a control's protected event method, as the user's action would.</summary>

@@ -93,7 +93,7 @@ Namespace Foxtable
                 Case Else
                     Throw New NotSupportedException(definition.Name.LocalName)
             End Select
-            control.Name = definition.@Name
+            control.Name = If(definition.@Name, "")
             If definition.@Text IsNot Nothing Then control.Text = definition.@Text
             If definition.@Checked = "True" Then CallByName(control, "Checked", CallType.Set, True)
             For Each a In definition.Attributes()

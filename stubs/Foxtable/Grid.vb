@@ -53,6 +53,8 @@ Namespace Foxtable
             Dim target = DataTable.Base
             Dim sourceColumns As New List(Of String)
             Grid.DataSource = Nothing
+            View.RowFilter = ""
+            View.Dispose()
             target.Clear()
             target.Columns.Clear()
             For Each item In m.Groups(1).Value.Split(","c)
@@ -80,10 +82,10 @@ Namespace Foxtable
             End Set
         End Property
 
-        ''' <summary>The row under the grid's cursor, or Nothing.</summary>
+        ''' <summary>The row under the grid's cursor (the first row until one is chosen), or Nothing.</summary>
         Public ReadOnly Property Current As Row
             Get
-                Dim i = If(Grid.CurrentCell Is Nothing, -1, Grid.CurrentCell.RowIndex)
+                Dim i = If(Grid.CurrentCell Is Nothing, 0, Grid.CurrentCell.RowIndex)
                 Return If(i >= 0 AndAlso i < View.Count, New Row(View(i).Row), Nothing)
             End Get
         End Property
