@@ -95,6 +95,9 @@ Public Module Harness
         fields.Rows.Add(1, "FMaterialId", "物料编码", "FNumber", "C", True, False, "")
         fields.Rows.Add(1, "FQty", "数量", "", "I", True, False, "")
         fields.Rows.Add(1, "FNote", "备注", "", "C", False, True, "")
+        data.Tables("金蝶云单据查询主表").Rows.Add(2, "供应商甲的订单", "PUR_PurchaseOrder", "YOUR_ACCT_ID")
+        fields.Rows.Add(2, "FBillNo", "单据编号", "", "C", True, True, "")
+        fields.Rows.Add(2, "FSupplierId", "供应商", "FName", "C", True, True, "甲")
         data.WriteXml(Path.Combine(folder, "Data.xml"), System.Data.XmlWriteMode.WriteSchema)
 
         Dim host As Control = Nothing

@@ -38,6 +38,7 @@ Public Class JobTests
     Public Sub WebApiTestWindowLooksUpBaseData()
         Ui(Sub()
                Const f = "WEBAPI测试窗口"
+               Forms(f).Window?.Close()
                Forms(f).Show()
                Assert.Equal({"请刷新"}, Tables(f & "_Table1").Cols.Select(Function(c) c.Name))
                Dim account = Ctl(f, "ComboBox2")
@@ -151,7 +152,7 @@ Public Class JobTests
                Messages.Clear()
                Dim document = Ctl(f, "ComboBox1")
                RaiseOn(document, "OnDropDown", EventArgs.Empty)
-               Assert.Equal("采购订单", document.ComboList)
+               Assert.Equal("采购订单|供应商甲的订单", document.ComboList)
                Ctl(f, "ComboBox2").Value = "本年度"
                document.Value = "采购订单"
                Assert.Equal({"CGDD001", "CGDD002", "CGDD003"}, Column(f & "_Table1", "单据编号"))
@@ -179,6 +180,8 @@ Public Class JobTests
                Assert.Null(row("分组代码"))
                row("产品线") = "H3C"
                Assert.Equal("1.01", row("分组代码"))
+               row("产品线") = Nothing
+               Assert.Null(row("分组代码"))
                Dim grid = materials.Grid
                For Each pair In {({"基本单位", "PCS|套"}), ({"物料属性", "外购|服务"})}
                    grid.CurrentCell = grid(grid.Columns(pair(0)).Index, 0)

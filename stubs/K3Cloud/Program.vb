@@ -265,7 +265,8 @@ Module Program
         For i = 1 To parts.Length - 1
             t = Prop(t, parts(i))
         Next
-        Return t
+        ' A base-data reference read without a sub-field gives its Id, as the server answers.
+        Return If(TypeOf t Is JObject, Prop(t, "Id"), t)
     End Function
 
     ' Tokens: 'string literal', number, word (field key or keyword), operator or parenthesis.
