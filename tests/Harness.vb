@@ -118,6 +118,7 @@ Public Module Harness
         thread.IsBackground = True
         thread.Start()
         ready.WaitOne()
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() host.Invoke(Sub() Application.ExitThread())
         Return host
     End Function
 
