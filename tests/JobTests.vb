@@ -138,6 +138,7 @@ Public Class JobTests
     Public Sub ChoosingAPurchaseHeaderShowsItsLines()
         Ui(Sub()
                LoadEachPage("采购订单", 1)
+               Assert.Equal({"11.3", "22.6"}, Column("采购订单_Table2", "含税单价"))
                Dim grid = Tables("采购订单_Table1").Grid
                grid.CurrentCell = grid(grid.Columns("单据编号").Index, 1)
                Assert.Equal({"CGDD002"}, Column("采购订单_Table2", "单据编号"))
