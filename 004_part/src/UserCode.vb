@@ -551,7 +551,7 @@ Public Module UserCode
         Dim time1 As DateTime = DateTime.Now
 
         Dim b5 As String = "销售订单"
-        Dim b6 As String = "应付单"
+        Dim b6 As String = "应收单"
 
         Dim b2 As String = OO_00oOO.Forms(b5).Controls("ComboBox5").value
         Dim b3 As String = OO_00oOO.Forms(b5).Controls("ComboBox6").value
