@@ -137,6 +137,13 @@ Namespace Foxtable
             End Set
         End Property
 
+        ''' <summary>Mono opens no list while it is empty, so a list that the DropDown handler filled opens now.</summary>
+        Protected Overrides Sub OnDropDown(e As EventArgs)
+            Dim wasEmpty = Items.Count = 0
+            MyBase.OnDropDown(e)
+            If wasEmpty AndAlso Items.Count > 0 AndAlso IsHandleCreated Then BeginInvoke(New Action(Sub() DroppedDown = True))
+        End Sub
+
         Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
             MyBase.OnSelectedIndexChanged(e)
             Commit()

@@ -103,6 +103,14 @@ Namespace Foxtable
             End Get
         End Property
 
+        ''' <summary>Ends the grid's edits, so that the data table holds what was typed.</summary>
+        Friend Sub CommitEdits()
+            Grid.EndEdit()
+            For Each row As System.Data.DataRowView In View
+                row.EndEdit()
+            Next
+        End Sub
+
         Public Sub AddNew(Optional count As Integer = 1)
             For i = 1 To count
                 DataTable.Base.Rows.Add(DataTable.Base.NewRow())

@@ -201,7 +201,8 @@ Namespace Foxtable
         End Sub
     End Class
 
-    ''' <summary>The main window: a tab with an editable grid for each of the project's data tables.</summary>
+    ''' <summary>The main window: a tab with an editable grid for each of the project's data tables, and a
+    ''' button that adds a row to the shown one.</summary>
     Public Class MainWindow
         Inherits Form
 
@@ -212,18 +213,30 @@ Namespace Foxtable
             Size = New Size(1000, 700)
             For Each t As System.Data.DataTable In Project.DataSet.Tables
                 Dim page As New TabPage(t.TableName) With {.Name = t.TableName}
+                Tables(t.TableName).Grid.AllowUserToAddRows = False
                 page.Controls.Add(Tables(t.TableName).Grid)
                 Tabs.TabPages.Add(page)
             Next
+            Dim tools As New ToolStrip()
+            tools.Items.Add("增加行", Nothing, Sub() MainTable.AddNew())
             Controls.Add(Tabs)
+            Controls.Add(tools)
             Controls.Add(RibbonMenu.StatusBar.Strip)
             MainTable = Tables(Tabs.TabPages(0).Name)
             AddHandler Tabs.SelectedIndexChanged,
                 Sub()
+                    CommitEdits()
                     MainTable = Tables(Tabs.SelectedTab.Name)
                     Project.RaiseProjectEvent("MainTableChanged", Nothing)
                 End Sub
+            AddHandler FormClosing, Sub() CommitEdits()
             AddHandler FormClosed, Sub() Project.Save()
+        End Sub
+
+        Private Sub CommitEdits()
+            For Each t As System.Data.DataTable In Project.DataSet.Tables
+                Tables(t.TableName).CommitEdits()
+            Next
         End Sub
     End Class
 End Namespace
