@@ -97,7 +97,7 @@ Namespace Foxtable
             If definition.@Text IsNot Nothing Then control.Text = definition.@Text
             If definition.@Checked = "True" Then CallByName(control, "Checked", CallType.Set, True)
             For Each a In definition.Attributes()
-                Dim handlerEvent = If(TypeOf control Is DataGridView, Nothing, control.GetType().GetEvent(a.Name.LocalName))
+                Dim handlerEvent = control.GetType().GetEvent(a.Name.LocalName)
                 If handlerEvent IsNot Nothing AndAlso handlerEvent.EventHandlerType Is GetType(EventHandler) Then
                     handlerEvent.AddEventHandler(control, New EventHandler(Sub(s, e) Project.Invoke(part, a.Value, New ControlEventArgs(Me, s))))
                 End If
