@@ -324,7 +324,7 @@ Public Module UserCode
 
         Dim time1 As DateTime = DateTime.Now
         Dim a As String = OO_00oOO.Forms("销售订单").Controls("ComboBox3").value
-        OO_00oOO.Forms("销售订单").Controls("Label10").text = "正在读取【" & a & "】入库单,请稍等..."
+        OO_00oOO.Forms("销售订单").Controls("Label10").text = "正在读取【" & a & "】出库单,请稍等..."
         Application.DoEvents()
         Dim b As String
         b = OO_00oOO.Forms("销售订单").Controls("ComboBox4").value
