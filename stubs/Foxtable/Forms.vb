@@ -199,6 +199,7 @@ Namespace Foxtable
                 Blank = value Is Nothing
                 If Not Blank Then MyBase.Value = CDate(value)
                 CustomFormat = If(Blank, " ", "yyyy-MM-dd")
+                Invalidate()
             End Set
         End Property
 
