@@ -66,7 +66,7 @@ Namespace Foxtable
                 Case "DateTimePicker" : control = New DateTimePicker With {.Width = 110}
                 Case "RadioButton" : control = New RadioButton With {.AutoSize = True}
                 Case "CheckBox" : control = New CheckBox With {.AutoSize = True}
-                Case "Button" : control = New Button
+                Case "Button" : control = New Button With {.AutoSize = True}
                 Case "SplitContainer"
                     Dim split As New SplitContainer With {.Orientation = Orientation.Horizontal}
                     Dim panels = {split.Panel1, DirectCast(split, System.Windows.Forms.SplitContainer).Panel2}
