@@ -117,7 +117,8 @@ Namespace Foxtable
             Next
         End Sub
 
-        ''' <summary>Shows just the columns named in "name|width|name|width...", in that order.</summary>
+        ''' <summary>Shows just the columns named in "name|width|name|width...", in that order: Mono sorts
+        ''' the columns by DisplayIndex after each change, ties at random, so each named one is put after all.</summary>
         Public Sub SetColVisibleWidth(spec As String)
             Dim p = spec.Split("|"c)
             For Each c As DataGridViewColumn In Grid.Columns
@@ -128,7 +129,7 @@ Namespace Foxtable
                 If c Is Nothing Then Continue For
                 c.Visible = True
                 c.Width = CInt(p(i + 1))
-                c.DisplayIndex = i \ 2
+                c.DisplayIndex = Grid.Columns.Count
             Next
         End Sub
 
