@@ -6,7 +6,7 @@ Namespace Foxtable
 
     Public Class Table
         Public ReadOnly DataTable As DataTable
-        Public ReadOnly Grid As New DataGridView With {.Dock = DockStyle.Fill, .BindingContext = New BindingContext()}
+        Public ReadOnly Grid As New TableGrid With {.Dock = DockStyle.Fill, .BindingContext = New BindingContext()}
         Private ReadOnly TableName As String
         Private ReadOnly Handlers As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
         Private View As System.Data.DataView
@@ -162,6 +162,26 @@ Namespace Foxtable
             box.AutoCompleteCustomSource = choices
             box.AutoCompleteSource = AutoCompleteSource.CustomSource
             box.AutoCompleteMode = If(choices.Count = 0, AutoCompleteMode.None, AutoCompleteMode.SuggestAppend)
+        End Sub
+    End Class
+
+    ''' <summary>A grid whose generated columns keep their order, visibility, width, format and choices when
+    ''' Mono rebuilds them as its window is made (after a form's AfterLoad).</summary>
+    Public Class TableGrid
+        Inherits DataGridView
+
+        Protected Overrides Sub OnHandleCreated(e As EventArgs)
+            Dim kept = Columns.Cast(Of DataGridViewColumn).OrderBy(Function(c) c.DisplayIndex).Select(Function(c) New With {c.Name, c.Visible, c.Width, c.DefaultCellStyle, c.Tag}).ToList()
+            MyBase.OnHandleCreated(e)
+            For Each k In kept
+                Dim c = Columns(k.Name)
+                If c Is Nothing Then Continue For
+                c.Visible = k.Visible
+                c.Width = k.Width
+                c.DefaultCellStyle = k.DefaultCellStyle
+                c.Tag = k.Tag
+                c.DisplayIndex = Columns.Count
+            Next
         End Sub
     End Class
 
