@@ -45,6 +45,7 @@ Public Class FunctionTests
         Ui(Sub()
                Dim answer = CStr(Functions.Execute("A6P89eZ2iwDuLADvr", Acct, User, Password, "BD_Customer", "C100", "客户乙", "乙", "S01", "乙乙", "126", 0, 0))
                Assert.StartsWith("成功_", answer)
+               Assert.Equal("客户乙", CStr(Query("BD_Customer", "FName", "FNumber = 'C100'")(0)(0)))
                Assert.Equal("err_保存失败", Functions.Execute("A6P89eZ2iwDuLADvr", Acct, User, Password, "BD_Customer", "C001", "客户甲", "", "S01", "", "126", 0, 0))
                Assert.Equal("err_登陆", Functions.Execute("A6P89eZ2iwDuLADvr", Acct, User, "wrong", "BD_Customer", "C101", "", "", "", "", "126", 0, 0))
                Assert.StartsWith("成功_", CStr(Functions.Execute("AylHPs5Il6NDeEk4r", Acct, User, Password, "BD_Department", "D100", "部门甲", 13, "126")))

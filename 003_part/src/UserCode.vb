@@ -132,7 +132,7 @@ Public Module UserCode
 
         Catch ex As Exception
 
-            MessageBox.Show("请检查VPN是否连接!")
+            MessageBox.Show("请检查VPN是否连接!" & vbCrLf & ex.Message)
 
         End Try
 
@@ -1130,7 +1130,7 @@ Public Module UserCode
                 input3("F_BHR_Assistant") = New JObject()
                 input3("F_BHR_Assistant")("FNumber") = value8
                 input3("FNumber") = value5
-                input3("FName") = value5
+                input3("FName") = value6
                 input3("F_BHR_Text") = value7
                 input3("FDescription") = value9
 
