@@ -20,7 +20,18 @@ Public Class RuleTests
                Ctl(f, "TextBox1").Value = "M00"
                Ctl(f, "Button1").PerformClick()
                Assert.Equal({"M001", "M002", "M003"}, Column(f & "_Table1", "产品长代码"))
+               ' Operators and organisations match the organisation text on their own field only.
+               Ctl(f, "TextBox1").Value = "OP"
+               Ctl(f, "TextBox3").Value = "telretra"
+               Ctl(f, "ComboBox1").Value = "制单人查询"
+               Ctl(f, "Button1").PerformClick()
+               Assert.Equal({"OP01"}, Column(f & "_Table1", "制单人代码"))
+               Ctl(f, "TextBox1").Value = "10"
+               Ctl(f, "ComboBox1").Value = "组织机构"
+               Ctl(f, "Button1").PerformClick()
+               Assert.Equal({"101"}, Column(f & "_Table1", "编码"))
                Ctl(f, "TextBox1").Value = ""
+               Ctl(f, "TextBox3").Value = ""
            End Sub)
     End Sub
 

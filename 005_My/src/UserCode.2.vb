@@ -176,13 +176,13 @@ Partial Public Module UserCode
             Case "制单人查询"
                 tableid = "BD_OPERATOR"
                 ZD_format = "FBizOrgId.fname,Fdept,FNumber,Fname,FOperatorId,FEntity_FEntryId,FStaffId"
-                gettext = "使用组织,部门,制单人代码,制单人姓名,内码,子内码,员工ID,FStaffId"
-                rowid = "C,C,C,C,I,I,I,I"
+                gettext = "使用组织,部门,制单人代码,制单人姓名,内码,子内码,员工ID"
+                rowid = "C,C,C,C,I,I,I"
                 If At3 <> "" Then
                     If filter = "" Then
                         ZD_content = " FBizOrgId.fname like '%" & At3 & "%' "
                     Else
-                        ZD_content = ZD_content & " and FBizOrgId.fname  like '%" & At3 & "%' "
+                        ZD_content = " and FBizOrgId.fname  like '%" & At3 & "%' "
                     End If
                 End If
                 filter = filter & ZD_content
@@ -196,7 +196,7 @@ Partial Public Module UserCode
                     If filter = "" Then
                         ZD_content = " FName like '%" & At3 & "%' "
                     Else
-                        ZD_content = ZD_content & " and FName like '%" & At3 & "%' "
+                        ZD_content = " and FName like '%" & At3 & "%' "
                     End If
                 End If
                 filter = filter & ZD_content
