@@ -98,6 +98,9 @@ Public Module Harness
         data.Tables("金蝶云单据查询主表").Rows.Add(2, "供应商甲的订单", "PUR_PurchaseOrder", "YOUR_ACCT_ID")
         fields.Rows.Add(2, "FBillNo", "单据编号", "", "C", True, True, "")
         fields.Rows.Add(2, "FSupplierId", "供应商", "FName", "C", True, True, "甲")
+        data.Tables("金蝶云单据查询主表").Rows.Add(3, "供应商银行账号", "BD_Customer", "YOUR_ACCT_ID")
+        fields.Rows.Add(3, "FNumber", "客户代码", "", "C", True, True, "")
+        fields.Rows.Add(3, "FName", "客户名称", "", "C", True, True, "甲")
         data.WriteXml(Path.Combine(folder, "Data.xml"), System.Data.XmlWriteMode.WriteSchema)
 
         Dim host As Control = Nothing

@@ -103,6 +103,8 @@ Public Class JobTests
             Assert.NotEmpty(lines)
             Assert.All(lines, Sub(n) Assert.Equal(headers(0), n))
             Assert.False(Ctl(f, split).Panel2.Collapsed)
+            Ctl(f, "ComboBox" & (2 * k)).Value = "全部"
+            Assert.Equal(headers, Column(f & "_Table" & (2 * k - 1), "单据编号"))
             Ctl(f, "RadioButton" & (2 * k)).PerformClick()
             Assert.True(Ctl(f, split).Panel2.Collapsed)
             Assert.Equal(headers.OrderBy(Function(n) n), Column(f & "_Table" & (2 * k), "单据编号").Distinct().OrderBy(Function(n) n))
@@ -153,7 +155,7 @@ Public Class JobTests
                Messages.Clear()
                Dim document = Ctl(f, "ComboBox1")
                RaiseOn(document, "OnDropDown", EventArgs.Empty)
-               Assert.Equal("采购订单|供应商甲的订单", document.ComboList)
+               Assert.Equal("采购订单|供应商甲的订单|供应商银行账号", document.ComboList)
                Ctl(f, "ComboBox2").Value = "本年度"
                document.Value = "采购订单"
                Assert.Equal({"CGDD001", "CGDD002", "CGDD003"}, Column(f & "_Table1", "单据编号"))
@@ -165,6 +167,8 @@ Public Class JobTests
                Ctl(f, "RadioButton2").PerformClick()
                Assert.True(Ctl(f, "SplitContainer2").Panel2.Collapsed)
                Assert.Equal(4, Column(f & "_Table2", "单据编号").Count)
+               Ctl(f, "ComboBox2").Value = "全部"
+               Assert.Empty({"CGDD001", "CGDD002", "CGDD003"}.Except(Column(f & "_Table2", "单据编号")))
                Assert.Empty(Messages)
            End Sub)
     End Sub

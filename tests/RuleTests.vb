@@ -59,6 +59,9 @@ Public Class RuleTests
                Ctl(f, "ComboBox2").Value = "本年度"
                Ctl(f, "ComboBox1").Value = "供应商甲的订单"
                Assert.Equal({"CGDD001"}, Column(f & "_Table1", "单据编号"))
+               ' A document without a date filter still narrows by the note alone.
+               Ctl(f, "ComboBox1").Value = "供应商银行账号"
+               Assert.Equal({"C001"}, Column(f & "_Table1", "客户代码"))
            End Sub)
     End Sub
 

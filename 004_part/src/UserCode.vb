@@ -58,12 +58,14 @@ Public Module UserCode
 
 
         Dim c As String
-        ' Only 某天 uses a single date. Every other choice, presets included, filters inclusively
-        ' from DateTimePicker1 to DateTimePicker2. The picker values are joined in as text, so the
-        ' date format is whatever their string form gives.
+        ' Only 某天 uses a single date and 全部 (both pickers empty) no date at all. Every other
+        ' choice filters inclusively from DateTimePicker1 to DateTimePicker2. The picker values
+        ' are joined in as text, so the date format is whatever their string form gives.
         If b = "某天" Then
 
             c = "  FDate= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker1").value & "'  "
+        ElseIf b = "全部" Then
+            c = "  1=1  "
         Else
             c = "  FDate>= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker1").value & "' and FDate <= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker2").value & "'   "
         End If
@@ -335,6 +337,8 @@ Public Module UserCode
         If b = "某天" Then
 
             c = "  FDate= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker3").value & "'  "
+        ElseIf b = "全部" Then
+            c = "  1=1  "
         Else
             c = "  FDate>= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker3").value & "' and FDate <= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker4").value & "'   "
         End If
@@ -572,6 +576,8 @@ Public Module UserCode
         Dim strF As String
         If b3 = "某天" Then
             strF = "  FDate= '" & d3 & "'  "
+        ElseIf b3 = "全部" Then
+            strF = "  1=1  "
         Else
             strF = "  FDate>= '" & d3 & "' and FDate <= '" & d4 & "'   "
         End If
@@ -813,6 +819,8 @@ Public Module UserCode
         Dim strF As String
         If b3 = "某天" Then
             strF = "  FDate= '" & d3 & "'  "
+        ElseIf b3 = "全部" Then
+            strF = "  1=1  "
         Else
             strF = "  FDate>= '" & d3 & "' and FDate <= '" & d4 & "'   "
         End If

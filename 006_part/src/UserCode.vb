@@ -129,8 +129,7 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker2").value = dtm.AddMonths(12).AddDays(-1)
 
             Case "全部"
-                ' 全部 leaves both pickers empty, yet the readers still build a date filter from
-                ' them.
+                ' 全部 leaves both pickers empty, and the readers then build no date filter.
                 e.Form.Controls("DateTimePicker2").value = Nothing
                 e.Form.Controls("DateTimePicker1").value = Nothing
 
@@ -163,6 +162,8 @@ Public Module UserCode
         If querykey = "某天" Then
             ' 某天 matches the single date in DateTimePicker1; DateTimePicker2 is ignored.
             filter = "  FDate= '" & Forms("采购订单").Controls("DateTimePicker1").value & "'  "
+        ElseIf querykey = "全部" Then
+            filter = "  1=1  "
         Else
             ' Picker values concatenate as text in the current culture's date format. An empty
             ' picker adds an empty string between the quotes.
@@ -375,6 +376,8 @@ Public Module UserCode
         End If
         If querykey = "某天" Then
             filter = "  FDate= '" & Forms("采购订单").Controls("DateTimePicker3").value & "'  "
+        ElseIf querykey = "全部" Then
+            filter = "  1=1  "
         Else
             filter = "  FDate>= '" & Forms("采购订单").Controls("DateTimePicker3").value & "' and FDate <= '" & Forms("采购订单").Controls("DateTimePicker4").value & "'   "
         End If
@@ -559,8 +562,8 @@ Public Module UserCode
         formTitle = "应付单"
         z101 = Forms(pubtitle).Controls("ComboBox5").value
         zt_filter = Forms(pubtitle).Controls("ComboBox6").value
-        ' These are held as DateTime, so an empty picker (全部) puts the default DateTime value into
-        ' the filter text, not the empty string the first two readers produce.
+        ' These are held as DateTime, so an empty picker puts the default DateTime value into the
+        ' filter text, not the empty string the first two readers produce.
         quanbu_start = Forms(pubtitle).Controls("DateTimePicker5").value
         quanbu_stop = Forms(pubtitle).Controls("DateTimePicker6").value
         moretitle1 = "RadioButton5"
@@ -573,6 +576,8 @@ Public Module UserCode
         Application.DoEvents()
         If zt_filter = "某天" Then
             filter = "  FDate= '" & quanbu_start & "'  "
+        ElseIf zt_filter = "全部" Then
+            filter = "  1=1  "
         Else
             filter = "  FDate>= '" & quanbu_start & "' and FDate <= '" & quanbu_stop & "'   "
         End If
@@ -777,6 +782,8 @@ Public Module UserCode
         Application.DoEvents()
         If zt_filter = "某天" Then
             filter = "  FDate= '" & quanbu_start & "'  "
+        ElseIf zt_filter = "全部" Then
+            filter = "  1=1  "
         Else
             filter = "  FDate>= '" & quanbu_start & "' and FDate <= '" & quanbu_stop & "'   "
         End If

@@ -119,10 +119,12 @@ Public Module UserCode
         Application.DoEvents()
 
         tj = Foxtable.OO_00oOO.Forms("调拨单").Controls("ComboBox2").value
-        ' 某天 matches DateTimePicker1 exactly; every other choice uses both pickers as an inclusive
-        ' range.
+        ' 某天 matches DateTimePicker1 exactly and 全部 reads every date; every other choice uses both
+        ' pickers as an inclusive range.
         If tj = "某天" Then
             S3 = "  FDate= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker1").value & "'  "
+        ElseIf tj = "全部" Then
+            S3 = "  1=1  "
         Else
             S3 = "  FDate>= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker1").value & "' and FDate <= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker2").value & "'   "
         End If

@@ -38,13 +38,14 @@ Public Module UserCode
         Dim 日期类型 As String = Foxtable.OO_00oOO.Forms("综合查询").Controls("ComboBox2").value
         Dim 字段类型 As String
         Dim 单据标识名 As Integer
-        Dim 过滤字符串 As String
+        ' Starts true, so the 备注 clauses below can each be joined with "and".
+        Dim 过滤字符串 As String = "  1=1  "
         Dim 来源文件 As String
         Dim 标题字符串 As String
         Dim 显示字段字符串 As String
         Dim 明细列 As List(Of Foxtable.DataRow)
-        ' No date filter is built for 供应商银行账号.
-        If 单据名称 <> "供应商银行账号" Then
+        ' No date filter is built for 供应商银行账号, nor for 全部 (both pickers empty).
+        If 单据名称 <> "供应商银行账号" AndAlso 日期类型 <> "全部" Then
             ' 某天 matches DateTimePicker1 exactly. Other types take the range inclusive at both
             ' ends.
             If 日期类型 = "某天" Then
