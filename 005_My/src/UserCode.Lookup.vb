@@ -24,13 +24,13 @@ Partial Public Module UserCode
 
         Dim tableid As String
         Dim srow As DataRow
-        Dim rowid As String
+        Dim types As String
         Dim rowtext As String
         Dim resultstr As String
         Dim time1 As Date
         Dim time2 As Date
         Dim conumts_timestr As String
-        Dim gettext As String
+        Dim captions As String
 
         Dim At1 As String = Forms("WEBAPI测试窗口").Controls("TextBox1").value
         Dim At2 As String = Forms("WEBAPI测试窗口").Controls("TextBox2").value
@@ -63,15 +63,15 @@ Partial Public Module UserCode
             End If
         End If
 
-        ' Each case sets tableid, the field list ZD_format, the captions in gettext, and one type
-        ' letter in rowid per caption, in the same order.
+        ' Each case sets tableid, the field list ZD_format, the captions, and one type
+        ' letter in types per caption, in the same order.
         Select Case form_LX
             Case "用户查询"
 
                 tableid = "SEC_User"
                 ZD_format = "FUserID ,FOrgOrgId ,FOrgOrgName , FName ,FMBACCONT,FDescription ,FUserAccount "
-                gettext = "用户ID,组织ID,组织名称,用户名称,云之家帐号,用户说明,用户账号"
-                rowid = "I,I,C,C,C,C,C"
+                captions = "用户ID,组织ID,组织名称,用户名称,云之家帐号,用户说明,用户账号"
+                types = "I,I,C,C,C,C,C"
                 ' User lookup drops the conditions built above. The code box is ignored, and the
                 ' name and organisation texts match FName and FOrgOrgName instead.
                 filter = ""
@@ -96,8 +96,8 @@ Partial Public Module UserCode
 
                 tableid = "BD_Customer"
                 ZD_format = "FUseOrgId.FName,FName,FNumber,FCUSTID ,FDocumentStatus "
-                gettext = "使用组织名称,客户名称,客户代码,内码,单据状态"
-                rowid = "C,C,C,I,C"
+                captions = "使用组织名称,客户名称,客户代码,内码,单据状态"
+                types = "C,C,C,I,C"
 
                 filter = filter & ZD_content
 
@@ -105,65 +105,65 @@ Partial Public Module UserCode
 
                 tableid = "BD_Supplier"
                 ZD_format = "FSupplierId,FName,Fnumber,FUseOrgId.FName"
-                gettext = "供应商内码,供应商名称,供应商代码,使用组织"
-                rowid = "I,C,C,C"
+                captions = "供应商内码,供应商名称,供应商代码,使用组织"
+                types = "I,C,C,C"
                 filter = filter & ZD_content
 
             Case "物料查询"
                 tableid = "BD_MATERIAL"
                 ZD_format = "FMATERIALID,FNumber,FName,Fspecification,FDescription, FErpClsID ,FBaseUnitId.FName,FUseOrgId.Fname,FBaseProperty,FDocumentStatus"
-                gettext = "物料内码,产品代码,产品名称,规格型号,产品描述,产品属性,产品单位,使用组织,分组,状态"
-                rowid = "I,C,C,C,C,C,C,C,C,C"
+                captions = "物料内码,产品代码,产品名称,规格型号,产品描述,产品属性,产品单位,使用组织,分组,状态"
+                types = "I,C,C,C,C,C,C,C,C,C"
 
                 filter = filter & ZD_content
 
             Case "结算方式"
                 tableid = "BD_SETTLETYPE"
                 ZD_format = "FID,FNumber,FName,FDescription, FUseOrgId.Fname,FDocumentStatus"
-                gettext = "内码,结算方式代码,结算方式名称,描述,使用组织,数据状态"
-                rowid = "I,C,C,C,C,C"
+                captions = "内码,结算方式代码,结算方式名称,描述,使用组织,数据状态"
+                types = "I,C,C,C,C,C"
                 filter = filter & ZD_content
 
             Case "收付款用途"
                 tableid = "CN_RECPAYPURPOSE"
                 ZD_format = "FID,FNumber,FName,FDescription, FRECPAYTYPE,FBUSINESSTYPE,FDocumentStatus"   'FRECPAYTYPE 收付款类型,FBUSINESSTYPE业务类型
-                gettext = "内码,结算方式代码,结算方式名称,描述,收付款类型,业务类型,数据状态"
-                rowid = "I,C,C,C,C,C,C"
+                captions = "内码,结算方式代码,结算方式名称,描述,收付款类型,业务类型,数据状态"
+                types = "I,C,C,C,C,C,C"
                 filter = filter & ZD_content
 
             Case "银行账号"
                 tableid = "CN_BANKACNT"
                 ZD_format = "FNumber,FName,FBANKID.FName,FACNTBRANCHNUMBER ,FACCOUNTTYPE, FUseOrgId.Fname,FDocumentStatus"
-                gettext = "银行账号代码,银行账号名称,开户银行,联行号,账号类型,使用组织,数据状态"
-                rowid = "C,C,C,C,C,C,C"
+                captions = "银行账号代码,银行账号名称,开户银行,联行号,账号类型,使用组织,数据状态"
+                types = "C,C,C,C,C,C,C"
                 filter = filter & ZD_content
 
             Case "仓库查询"
                 tableid = "BD_STOCK" '仓库
                 ZD_format = "FStockId,FGroup.FNumber,FNumber,Fname,FDescription,FAddress,FStockProperty, FStockStatusType, FUseOrgId.Fname,FDocumentStatus,FCreateOrgId.Fname"
-                gettext = "仓库ID,分组, 仓库代码,仓库名称,描述,仓库地址,仓库属性, 库存状态类型,使用组织,数据状态,创建组织"
-                rowid = "I,C,C,C,C,C,C,C,C,C,C"
+                captions = "仓库ID,分组, 仓库代码,仓库名称,描述,仓库地址,仓库属性, 库存状态类型,使用组织,数据状态,创建组织"
+                types = "I,C,C,C,C,C,C,C,C,C,C"
                 filter = filter & ZD_content
 
             Case "人员查询"
                 tableid = "BD_Empinfo"
                 ZD_format = "FID,FNumber,Fname,FStaffNumber, FWorkOrgId.fname,FBaseProperty3,FDocumentStatus"
-                gettext = "人员ID,人员代码,姓名,员工号码,使用组织,所在部门,状态"
-                rowid = "I,C,C,C,C,C,C"
+                captions = "人员ID,人员代码,姓名,员工号码,使用组织,所在部门,状态"
+                types = "I,C,C,C,C,C,C"
                 filter = filter & ZD_content
 
             Case "单位查询", "部门查询"
                 tableid = "BD_Department"
                 ZD_format = "FDEPTID,FNumber,Fname,FUseOrgId.fname,FDocumentStatus"
-                gettext = "部门ID,部门代码,部门名称,使用组织,状态"
-                rowid = "I,C,C,C,C"
+                captions = "部门ID,部门代码,部门名称,使用组织,状态"
+                types = "I,C,C,C,C"
                 filter = filter & ZD_content
 
             Case "事业部"
                 tableid = "BD_Department"
                 ZD_format = "FDEPTID,FNumber,Fname,FUseOrgId.fname,FDocumentStatus"
-                gettext = "部门ID,部门代码,部门名称,使用组织,状态"
-                rowid = "I,C,C,C,C"
+                captions = "部门ID,部门代码,部门名称,使用组织,状态"
+                types = "I,C,C,C,C"
                 filter = filter & ZD_content
                 ' On top of any typed conditions, this adds a fixed name match and excludes codes
                 ' that contain a dot.
@@ -176,8 +176,8 @@ Partial Public Module UserCode
             Case "制单人查询"
                 tableid = "BD_OPERATOR"
                 ZD_format = "FBizOrgId.fname,Fdept,FNumber,Fname,FOperatorId,FEntity_FEntryId,FStaffId"
-                gettext = "使用组织,部门,制单人代码,制单人姓名,内码,子内码,员工ID"
-                rowid = "C,C,C,C,I,I,I"
+                captions = "使用组织,部门,制单人代码,制单人姓名,内码,子内码,员工ID"
+                types = "C,C,C,C,I,I,I"
                 If At3 <> "" Then
                     If filter = "" Then
                         ZD_content = " FBizOrgId.fname like '%" & At3 & "%' "
@@ -190,8 +190,8 @@ Partial Public Module UserCode
             Case "组织机构"
                 tableid = "ORG_Organizations"
                 ZD_format = "FOrgID,FNumber,FName,FDocumentStatus"
-                gettext = "内码,编码,组织名称,状态"
-                rowid = "I,C,C,C"
+                captions = "内码,编码,组织名称,状态"
+                types = "I,C,C,C"
                 If At3 <> "" Then
                     If filter = "" Then
                         ZD_content = " FName like '%" & At3 & "%' "
@@ -204,8 +204,8 @@ Partial Public Module UserCode
             Case "产品线", "销售类型", "补偿类型", "销售退货原因", "采购退料原因"
                 tableid = "BOS_ASSISTANTDATA_DETAIL" '基础资料
                 ZD_format = "FNumber,FDataValue,FId.FName"
-                gettext = "编码,名称,类别名称"
-                rowid = "C,C,C"
+                captions = "编码,名称,类别名称"
+                types = "C,C,C"
                 ' These types ignore all three text boxes. The filter only matches the category
                 ' name against the selected type.
                 filter = " FId.FName like '%" & form_LX & "%' "
@@ -213,22 +213,22 @@ Partial Public Module UserCode
             Case "销售合同号查询"
                 tableid = "kd60d1eb9f45e4964b00c29d1a19049fa" '基础资料
                 ZD_format = "FID,FCreateOrgId.fname,FUseOrgId.fname,FNumber,Fname,FAmount2,FBase1.FNAME,FLargeText,FCreatorId.FNAME,FCreateDate,FDocumentStatus"
-                gettext = "FID,创建组织,组织名称,合同编码,销售合同号,合同总额,客户具体名称,内容描述,创建人,创建日期,数据状态"
-                rowid = "I,C,C,C,C,B,C,C,C,D,C"
+                captions = "FID,创建组织,组织名称,合同编码,销售合同号,合同总额,客户具体名称,内容描述,创建人,创建日期,数据状态"
+                types = "I,C,C,C,C,B,C,C,C,D,C"
                 filter = filter & ZD_content
 
             Case "采购合同号查询"
                 tableid = "k7dc42b6f43a442dc8790f65ed4319191" '基础资料
                 ZD_format = "FID,FCreateOrgId.fname,FUseOrgId.fname,FNumber,Fname,FDescription,FCreatorId.FNAME,FCreateDate,FDocumentStatus"
-                gettext = "FID,创建组织,组织名称,合同编码,采购合同号,描述,创建人,创建日期,数据状态"
-                rowid = "I,C,C,C,C,C,C,D,C"
+                captions = "FID,创建组织,组织名称,合同编码,采购合同号,描述,创建人,创建日期,数据状态"
+                types = "I,C,C,C,C,C,C,D,C"
                 filter = filter & ZD_content
 
             Case "往来业务编码查询"
                 tableid = "k531f5d1944b24475b01cd8b7bb6074b8" '基础资料
                 ZD_format = "FID, FNumber, Fname, F_BHR_Assistant.FDataValue, F_BHR_Text, FDescription, F_BHR_Base ,FCreatorId.FNAME, FCreateDate,FDocumentStatus, FCreateOrgId.fname,FUseOrgId.fname"
-                gettext = "FID,证书编码,证书名称, 补偿类型,                    来源,    内容描述,     供应商名称, 创建人,            创建日期,  数据状态,      创建组织,    使用组织名称"
-                rowid = "I,C,C,C,C,C,C,C,D,C,C,C"
+                captions = "FID,证书编码,证书名称, 补偿类型,                    来源,    内容描述,     供应商名称, 创建人,            创建日期,  数据状态,      创建组织,    使用组织名称"
+                types = "I,C,C,C,C,C,C,C,D,C,C,C"
 
                 filter = filter & ZD_content
 
@@ -238,8 +238,8 @@ Partial Public Module UserCode
                 ZD_format = "FOwnerName,FStockId,FStockId.FNumber,FStockName,FMaterialId,FMaterialID.FNumber,FMaterialID.Fname,FMaterialID.Fspecification,  FMaterialID.FDescription   , FBaseQty,FStockOrgId.FNUMBER"
                 ' The default filter is a fixed owner name plus a positive base quantity.
                 filter = " FOwnerName like '%telretra%' and  FBaseQty>0 "
-                gettext = "组织名称,仓库内码,仓库代码,仓库名称,物料内码,产品长代码,产品名称,规格型号,产品描述,库存数量,组织编码"
-                rowid = "C,I,C,C,I,C,C,C,C,I,C"
+                captions = "组织名称,仓库内码,仓库代码,仓库名称,物料内码,产品长代码,产品名称,规格型号,产品描述,库存数量,组织编码"
+                types = "C,I,C,C,I,C,C,C,C,I,C"
                 ' A code entry replaces the whole default filter, so the fixed owner and
                 ' FBaseQty>0 conditions drop out. Name and owner conditions are then appended.
                 If At1 <> "" Then
@@ -290,7 +290,7 @@ Partial Public Module UserCode
                 Application.DoEvents()
                 ' Fills WEBAPI测试窗口_Table1 using the captions and type letters chosen in the Select
                 ' Case.
-                Functions.Execute("WEBAPI_analyze", "WEBAPI测试窗口_Table1", gettext, rowid, resultstr)
+                Functions.Execute("WEBAPI_analyze", "WEBAPI测试窗口_Table1", captions, types, resultstr)
                 time1 = Date.Now
                 rowtext = ",解析耗时:" & (time1 - time2).TotalSeconds & "秒"
                 Forms("WEBAPI测试窗口").Controls("Label1").text = conumts_timestr & rowtext & ",总耗时:" & (time1 - beginTime).TotalSeconds & "秒"
