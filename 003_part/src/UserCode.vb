@@ -14,12 +14,9 @@ Public Module UserCode
     Private ReadOnly K3CloudUrl As String = If(Environment.GetEnvironmentVariable("K3CLOUD_URL"), "http://10.200.8.1/k3cloud/")
 
     Public Function AQoq3GVaWcC9nwqqC(Args() As Object) As Object
-        Dim funcName As String = Args(0)
-        Dim value As String = Args(1)
-        Dim value2 As String = Args(2)
-        Dim value3 As String = Args(3)
-        Dim value4 As String = Args(4)
-        Dim value5 As String = Args(5)
+        Dim formId As String = Args(3)
+        Dim fieldKeys As String = Args(4)
+        Dim filterString As String = Args(5)
         '01 登陆函数（传入3个参数）
         Dim Data = New JObject()
         Dim jaData = New JArray()
@@ -72,9 +69,9 @@ Public Module UserCode
 
                     Dim Data2 = New JObject()
                     Dim dataContent As JObject = New JObject()
-                    dataContent("FormId") = value3
-                    dataContent("FieldKeys") = value4
-                    dataContent("FilterString") = value5
+                    dataContent("FormId") = formId
+                    dataContent("FieldKeys") = fieldKeys
+                    dataContent("FilterString") = filterString
                     dataContent("OrderString") = ""
                     dataContent("TopRowCount") = 0
                     dataContent("StartRow") = 0
@@ -367,7 +364,6 @@ Public Module UserCode
                 If resultStatus Then
                     '获取单据主表的ID
                     Dim BillId As Integer = resultJobject("Result")("Id")
-                    Dim BillNumber As String = resultJobject("Result")("Number")
 
                     '单据提交
                     Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & BillId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
@@ -613,7 +609,6 @@ Public Module UserCode
                     If resultStatus Then
                         Dim newMaterialId As Integer = resultJobject("Result")("Id")   '返回物料的ID
                         Output.Show(newMaterialId)
-                        Dim BillNumber As String = resultJobject("Result")("Number") '返回单据代码
 
                         '单据提交
                         Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & newMaterialId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
@@ -718,13 +713,10 @@ Public Module UserCode
         Dim lineItem5 As New JObject()
         Dim lineItem6 As New JObject()
         Dim lineItem7 As New JObject()
-        Dim Data = New JObject()
 
-        Dim lineItem8 As New JObject()
         Dim lineItem9 As New JObject()
         Dim NeedUpDateFields As New JArray()
         Dim NeedReturnFields As New JArray()
-        Dim input As New JArray()
 
         lineItem("NeedUpDateFields") = NeedUpDateFields
         lineItem("NeedReturnFields") = NeedReturnFields
@@ -857,7 +849,6 @@ Public Module UserCode
                 If resultStatus Then
                     '获取单据主表的ID
                     Dim BillId As Integer = resultJobject("Result")("Id")
-                    Dim BillNumber As String = resultJobject("Result")("Number")
 
                     '单据提交
                     Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & BillId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
@@ -1006,12 +997,11 @@ Public Module UserCode
                 Dim resultJobject As JObject = JObject.Parse(resultStr)
                 Dim resultStatus As Boolean = resultJobject("Result")("ResponseStatus")("IsSuccess")
                 If resultStatus Then
-                    Dim materiaId As Integer = resultJobject("Result")("Id")
-                    Output.Show(materiaId)
-                    Dim BillNumber As String = resultJobject("Result")("Number")
+                    Dim BillId As Integer = resultJobject("Result")("Id")
+                    Output.Show(BillId)
 
                     '单据提交
-                    Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & materiaId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
+                    Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & BillId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
                     Dim Jobject2 As JObject = JObject.Parse(v_json_input2)
                     Dim webapidataset2 As New JObject() '数据请求
                     webapidataset2("FormId") = value4
@@ -1022,14 +1012,14 @@ Public Module UserCode
                     If resultJobject2("Result")("ResponseStatus")("IsSuccess") Then
                         Output.Show("提交成功")
                         '单据审核
-                        Dim v_json As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & materiaId & """, ""InterationFlags"": """", ""NetworkCtrl"": """", ""IsVerifyProcInst"": """" }"
+                        Dim v_json As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & BillId & """, ""InterationFlags"": """", ""NetworkCtrl"": """", ""IsVerifyProcInst"": """" }"
                         Dim Jobject3 As JObject = JObject.Parse(v_json)
                         Dim webapidataset3 As New JObject() '数据请求
                         webapidataset3("FormId") = value4
                         webapidataset3("data") = Jobject3
                         Dim resultStr3 As String = Functions.Execute("WEBAPI_audit", {cc, HttpFunctions.CompressJson(webapidataset3)})
                         Output.Show(resultStr3)
-                        Return "成功_" & materiaId
+                        Return "成功_" & BillId
                     Else
                         Output.Show("提交失败" & resultStr2)
                         Return "err_提交失败"
@@ -1164,12 +1154,11 @@ Public Module UserCode
                     Dim resultJobject As JObject = JObject.Parse(resultStr)
                     Dim resultStatus As Boolean = resultJobject("Result")("ResponseStatus")("IsSuccess")
                     If resultStatus Then
-                        Dim materiaId As Integer = resultJobject("Result")("Id")
-                        Output.Show(materiaId)
-                        Dim BillNumber As String = resultJobject("Result")("Number")
+                        Dim BillId As Integer = resultJobject("Result")("Id")
+                        Output.Show(BillId)
 
                         '单据提交
-                        Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & materiaId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
+                        Dim v_json_input2 As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & BillId & """, ""SelectedPostId"": 0, ""NetworkCtrl"": """" }"
                         Dim Jobject2 As JObject = JObject.Parse(v_json_input2)
                         Dim webapidataset2 As New JObject() '数据请求
                         webapidataset2("FormId") = value4
@@ -1180,14 +1169,14 @@ Public Module UserCode
                         If resultJobject2("Result")("ResponseStatus")("IsSuccess") Then
                             Output.Show("提交成功")
                             '单据审核
-                            Dim v_json As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & materiaId & """, ""InterationFlags"": """", ""NetworkCtrl"": """", ""IsVerifyProcInst"": """" }"
+                            Dim v_json As String = "{ ""CreateOrgId"": 0, ""Numbers"": [], ""Ids"": """ & BillId & """, ""InterationFlags"": """", ""NetworkCtrl"": """", ""IsVerifyProcInst"": """" }"
                             Dim Jobject3 As JObject = JObject.Parse(v_json)
                             Dim webapidataset3 As New JObject() '数据请求
                             webapidataset3("FormId") = value4
                             webapidataset3("data") = Jobject3
                             Dim resultStr3 As String = Functions.Execute("WEBAPI_audit", {cc, HttpFunctions.CompressJson(webapidataset3)})
                             Output.Show(resultStr3)
-                            Return "成功_" & materiaId
+                            Return "成功_" & BillId
                         Else
                             Output.Show("提交失败" & resultStr2)
                             Return "err_提交失败"
