@@ -21,8 +21,8 @@ Public Module UserCode
     End Sub
 
     Sub ABRzDVnOPXG4AJUIT(ByVal e As Foxtable.ControlEventArgs)
-        Dim tj As String = e.Form.Controls("ComboBox2").value
-        Select Case tj
+        Dim period As String = e.Form.Controls("ComboBox2").value
+        Select Case period
             Case "某天"
                 e.Form.Controls("DateTimePicker1").Enabled = True
                 e.Form.Controls("DateTimePicker2").Enabled = False
@@ -41,7 +41,7 @@ Public Module UserCode
         End Select
 
 
-        Select Case tj
+        Select Case period
             Case "今天"
                 e.Form.Controls("DateTimePicker1").Value = Date.Today
                 e.Form.Controls("DateTimePicker2").Value = Date.Today
@@ -77,7 +77,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker1").Value = dtThisQ.AddMonths(-3)
                 e.Form.Controls("DateTimePicker2").Value = dtThisQ.AddMonths(0).AddDays(-1)
             Case "近季度"
-                Dim dtThisQ = New Date(Date.Today.Year, (Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1), 1)
                 ' Rolling three months back from today, not a calendar quarter.
                 e.Form.Controls("DateTimePicker1").Value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker2").Value = Date.Today
@@ -104,37 +103,36 @@ Public Module UserCode
     Sub AoAT3YlarKp4gnEA5(ByVal e As Foxtable.ControlEventArgs)
         Dim t1 As Date = Date.Now
 
-        Dim s2, s1, s, S3, fOperate, zt, tj As String
+        Dim captions, fieldKeys, types, filter, formId, account, period As String
         Dim dr As DataRow
         Dim sJson As String
         Dim rd As Row
 
-        Dim dtS As Date
         Dim dtE As Date
 
-        zt = Foxtable.OO_00oOO.Forms("调拨单").Controls("ComboBox1").value
+        account = Foxtable.OO_00oOO.Forms("调拨单").Controls("ComboBox1").value
 
-        OO_00oOO.Forms("调拨单").Controls("Label10").text = "正在读取【" & zt & "】调拨单,请稍等..."
+        OO_00oOO.Forms("调拨单").Controls("Label10").text = "正在读取【" & account & "】调拨单,请稍等..."
         ' Lets the label repaint before the web calls block the form.
         Application.DoEvents()
 
-        tj = Foxtable.OO_00oOO.Forms("调拨单").Controls("ComboBox2").value
+        period = Foxtable.OO_00oOO.Forms("调拨单").Controls("ComboBox2").value
         ' 某天 matches DateTimePicker1 exactly and 全部 reads every date; every other choice uses both
         ' pickers as an inclusive range.
-        If tj = "某天" Then
-            S3 = "  FDate= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker1").value & "'  "
-        ElseIf tj = "全部" Then
-            S3 = "  1=1  "
+        If period = "某天" Then
+            filter = "  FDate= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker1").value & "'  "
+        ElseIf period = "全部" Then
+            filter = "  1=1  "
         Else
-            S3 = "  FDate>= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker1").value & "' and FDate <= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker2").value & "'   "
+            filter = "  FDate>= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker1").value & "' and FDate <= '" & Foxtable.OO_00oOO.Forms("调拨单").Controls("DateTimePicker2").value & "'   "
         End If
 
-        If zt = "" Then
+        If account = "" Then
             MessageBox.Show("请先选择金蝶云账号,谢谢!")
         Else
             ' Quotes are doubled so account names containing an apostrophe still match in the
             ' filter.
-            dr = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & zt.Replace("'", "''") & "'")
+            dr = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & account.Replace("'", "''") & "'")
             If dr Is Nothing = False Then
 
                 ' With RadioButton1 checked, headers are fetched on their own into Table1 and the
@@ -145,17 +143,17 @@ Public Module UserCode
                     Foxtable.OO_00oOO.Forms("调拨单").Controls("SplitContainer4").Panel2.Collapsed = False
 
 
-                    fOperate = "STK_TransferDirect" '调拨方向表
-                    s1 = "FBillNo,FDocumentStatus,FStockOrgId.FNAME,FStockOutOrgId.FNAME,FDate,FBillTypeID.FNAME,FTransferBizType,FTransferDirect,FCreatorId.FNAME,FCreateDate,FNote,FSaleDeptId.FNAME,FSalerId.FNAME,FCustID.FNAME,FREMARK,F_BHR_Text,F_BHR_Date,F_BHR_Text1,F_BHR_Text2,F_BHR_Text3,F_BHR_Text4,F_BHR_Base1.FNAME,F_BHR_Text5"
-                    S2 = "  单据编号,单据状态,调入库存组织,调出库存组织,日期,单据类型,调拨类型,调拨方向,创建人,创建日期,备注,销售部门,销售员,对应客户,备注2,用户单位联系人,希望到货时间,调拨合同,用户单位联系电话,用户地址,用户单位名称,事业部,流程单据编号"
+                    formId = "STK_TransferDirect" '调拨方向表
+                    fieldKeys = "FBillNo,FDocumentStatus,FStockOrgId.FNAME,FStockOutOrgId.FNAME,FDate,FBillTypeID.FNAME,FTransferBizType,FTransferDirect,FCreatorId.FNAME,FCreateDate,FNote,FSaleDeptId.FNAME,FSalerId.FNAME,FCustID.FNAME,FREMARK,F_BHR_Text,F_BHR_Date,F_BHR_Text1,F_BHR_Text2,F_BHR_Text3,F_BHR_Text4,F_BHR_Base1.FNAME,F_BHR_Text5"
+                    captions = "  单据编号,单据状态,调入库存组织,调出库存组织,日期,单据类型,调拨类型,调拨方向,创建人,创建日期,备注,销售部门,销售员,对应客户,备注2,用户单位联系人,希望到货时间,调拨合同,用户单位联系电话,用户地址,用户单位名称,事业部,流程单据编号"
                     ' The field, caption and type lists line up by position, 23 entries each; D
                     ' sits at the three date fields.
-                    S = "C,C,C,C,D,C,C,C,C,D,C,C,C,C,C,C,D,C,C,C,C,C,C"
+                    types = "C,C,C,C,D,C,C,C,C,D,C,C,C,C,C,C,D,C,C,C,C,C,C"
 
 
-                    sJson = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), fOperate, s1, S3)
+                    sJson = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), formId, fieldKeys, filter)
                     '不需要显示所有列
-                    OO_00oOO.Functions.Execute("WEBAPI_analyze", "调拨单_Table1", S2, S, sJson)
+                    OO_00oOO.Functions.Execute("WEBAPI_analyze", "调拨单_Table1", captions, types, sJson)
 
                     Oo_00oOO.Tables("调拨单_Table1").SetColVisibleWidth("单据编号|80|日期|80|调拨合同|80|事业部|80|销售部门|80|销售员|90|单据类型|80|对应客户|80|调出库存组织|80|创建日期|80|创建人|80|备注|80|流程单据编号|80")
                     Oo_00oOO.Tables("调拨单_Table1").AutoSizeCols(2)
@@ -166,20 +164,20 @@ Public Module UserCode
 
                 ' Table2 is always refilled, with header fields plus 16 line fields, so it also
                 ' carries the bill number used for filtering.
-                fOperate = "STK_TransferDirect" '调拨方向表
-                s1 = "FBillNo,FDocumentStatus,FStockOrgId.FNAME,FStockOutOrgId.FNAME,FDate,FBillTypeID.FNAME,FTransferBizType,FTransferDirect,FCreatorId.FNAME,FCreateDate,FNote,FSaleDeptId.FNAME,FSalerId.FNAME,FCustID.FNAME,FREMARK,F_BHR_Text,F_BHR_Date,F_BHR_Text1,F_BHR_Text2,F_BHR_Text3,F_BHR_Text4,F_BHR_Base1.FNAME,F_BHR_Text5"
-                s1 &= ",FMaterialId.FNUMBER,FMaterialName,FModel,FSrcStockId.FNAME,FDestStockId.FNAME,FUnitID.FNAME,FQty,FAuxPropId,FNoteEntry,FActQty,FTaxPrice,FAllAmount,FTaxRate,FConsignPrice,FTaxAmount,FConsignAmount"
-                S2 = "  单据编号,单据状态,调入库存组织,调出库存组织,日期,单据类型,调拨类型,调拨方向,创建人,创建日期,备注,销售部门,销售员,对应客户,备注2,用户单位联系人,希望到货时间,调拨合同,用户单位联系电话,用户地址,用户单位名称,事业部,流程单据编号"
-                S2 &= ",物料编码,物料名称,规格型号,调出仓库,调入仓库,单位,调拨数量,辅助属性,物料备注,实收数量,含税单价,价税合计,税率,单价,税额,金额"
-                S = "C,C,C,C,D,C,C,C,C,D,C,C,C,C,C,C,D,C,C,C,C,C,C"
+                formId = "STK_TransferDirect" '调拨方向表
+                fieldKeys = "FBillNo,FDocumentStatus,FStockOrgId.FNAME,FStockOutOrgId.FNAME,FDate,FBillTypeID.FNAME,FTransferBizType,FTransferDirect,FCreatorId.FNAME,FCreateDate,FNote,FSaleDeptId.FNAME,FSalerId.FNAME,FCustID.FNAME,FREMARK,F_BHR_Text,F_BHR_Date,F_BHR_Text1,F_BHR_Text2,F_BHR_Text3,F_BHR_Text4,F_BHR_Base1.FNAME,F_BHR_Text5"
+                fieldKeys &= ",FMaterialId.FNUMBER,FMaterialName,FModel,FSrcStockId.FNAME,FDestStockId.FNAME,FUnitID.FNAME,FQty,FAuxPropId,FNoteEntry,FActQty,FTaxPrice,FAllAmount,FTaxRate,FConsignPrice,FTaxAmount,FConsignAmount"
+                captions = "  单据编号,单据状态,调入库存组织,调出库存组织,日期,单据类型,调拨类型,调拨方向,创建人,创建日期,备注,销售部门,销售员,对应客户,备注2,用户单位联系人,希望到货时间,调拨合同,用户单位联系电话,用户地址,用户单位名称,事业部,流程单据编号"
+                captions &= ",物料编码,物料名称,规格型号,调出仓库,调入仓库,单位,调拨数量,辅助属性,物料备注,实收数量,含税单价,价税合计,税率,单价,税额,金额"
+                types = "C,C,C,C,D,C,C,C,C,D,C,C,C,C,C,C,D,C,C,C,C,C,C"
                 ' These 16 types match the 16 line fields and captions added above.
-                S &= ",C,C,C,C,C,C,I,C,C,I,B,B,B,B,B,B"
+                types &= ",C,C,C,C,C,C,I,C,C,I,B,B,B,B,B,B"
 
 
 
-                sJson = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), fOperate, s1, S3)
+                sJson = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), formId, fieldKeys, filter)
                 '不需要显示所有列
-                OO_00oOO.Functions.Execute("WEBAPI_analyze", "调拨单_Table2", S2, S, sJson)
+                OO_00oOO.Functions.Execute("WEBAPI_analyze", "调拨单_Table2", captions, types, sJson)
                 If Foxtable.OO_00oOO.Forms("调拨单").Controls("RadioButton1").checked Then
 
                     Oo_00oOO.Tables("调拨单_Table2").SetColVisibleWidth("单据编号|80|调拨合同|80|物料编码|90|物料名称|90|规格型号|90|调拨数量|90|调出仓库|90|调入仓库|90|物料备注|90|实收数量|90")
@@ -200,7 +198,6 @@ Public Module UserCode
                 Oo_00oOO.Tables("调拨单_Table2").AutoSizeCols(2)
 
                 dtE = Now
-                dtS = dtE
                 ' Elapsed time runs from the start of the handler, so it covers both web reads.
                 OO_00oOO.Forms("调拨单").Controls("Label10").text = "耗时:" & (dtE - t1).TotalSeconds & "秒"
             Else
