@@ -8,10 +8,10 @@ Public Module UserCode
         ' This gives each grid a 请刷新 column so the width below has a column to apply to.
         sql = " select C AS 请刷新 " & " from {列属性} where C='-1ewrw322##3-'  "
         ' Covers 综合查询_Table1 and 综合查询_Table2.
-        For my_i As Int32 = 1 To 2 Step 1
-            Foxtable.OO_00oOO.Tables("综合查询_Table" & CStr(my_i)).Fill(sql, True) '用接口填充
-            Foxtable.OO_00oOO.Tables("综合查询_Table" & CStr(my_i)).SetColVisibleWidth("请刷新|160") '调整宽度
-            Foxtable.OO_00oOO.DataTables("综合查询_Table" & CStr(my_i)).AddUserStyle("a", Drawing.Color.PowderBlue, Drawing.Color.Black)
+        For my_i As Int32 = 1 To 2
+            Foxtable.OO_00oOO.Tables("综合查询_Table" & my_i).Fill(sql, True) '用接口填充
+            Foxtable.OO_00oOO.Tables("综合查询_Table" & my_i).SetColVisibleWidth("请刷新|160") '调整宽度
+            Foxtable.OO_00oOO.DataTables("综合查询_Table" & my_i).AddUserStyle("a", Drawing.Color.PowderBlue, Drawing.Color.Black)
 
         Next
     End Sub
@@ -62,15 +62,15 @@ Public Module UserCode
         格式行 = Foxtable.OO_00oOO.DataTables("金蝶云单据查询主表").Find("单据名称='" & Replace(单据名称, "'", "''") & "' AND 账套标识名='" & Foxtable.OO_00oOO.Vars("K3CloudZTID") & "'")
         If (Not 格式行 Is Nothing) Then
             来源文件 = 格式行("单据标识名")
-            单据标识名 = CInt(格式行("ID"))
+            单据标识名 = 格式行("ID")
             ' With RadioButton1 checked, Table1 gets the header fields and Table2 the detail
             ' fields. Otherwise the lower panel is collapsed and every shown field goes to Table2.
             If Foxtable.OO_00oOO.Forms("综合查询").Controls("RadioButton1").checked Then
                 e.Form.Controls("SplitContainer2").Panel2.Collapsed = False '显示分隔条
                 ' FBillNo and FNumber go into both lists whatever 是否主表字段 says, so header and
                 ' detail rows both carry them.
-                Dim 显示列 As List(Of Foxtable.DataRow) = OO_00oOO.DataTables("金蝶云关联表字段说明").Select("[DJID] =" & CStr(单据标识名) & " And [是否显示]=TRUE AND ([是否主表字段]=true  or [字段名]='FBillNo'  or [字段名]='FNumber'      ) ")
-                明细列 = OO_00oOO.DataTables("金蝶云关联表字段说明").Select("[DJID] =" & CStr(单据标识名) & " And [是否显示]=TRUE AND ([是否主表字段]=false or [字段名]='FBillNo'  or [字段名]='FNumber'      ) ")
+                Dim 显示列 As List(Of Foxtable.DataRow) = OO_00oOO.DataTables("金蝶云关联表字段说明").Select("[DJID] =" & 单据标识名 & " And [是否显示]=TRUE AND ([是否主表字段]=true  or [字段名]='FBillNo'  or [字段名]='FNumber'      ) ")
+                明细列 = OO_00oOO.DataTables("金蝶云关联表字段说明").Select("[DJID] =" & 单据标识名 & " And [是否显示]=TRUE AND ([是否主表字段]=false or [字段名]='FBillNo'  or [字段名]='FNumber'      ) ")
                 ' Title, field and type lists are built in the same order, one entry per config
                 ' row. Trim(",") drops the leading comma of the first append: "" & "," & "X" gives
                 ' "X".
@@ -107,7 +107,7 @@ Public Module UserCode
                 Foxtable.Output.Show(字段类型)
             Else
                 e.Form.Controls("SplitContainer2").Panel2.Collapsed = True  '隐藏分隔条
-                明细列 = OO_00oOO.DataTables("金蝶云关联表字段说明").Select("[DJID] =" & CStr(单据标识名) & " And [是否显示]=TRUE  ")
+                明细列 = OO_00oOO.DataTables("金蝶云关联表字段说明").Select("[DJID] =" & 单据标识名 & " And [是否显示]=TRUE  ")
             End If
             标题字符串 = ""
             显示字段字符串 = ""
@@ -196,13 +196,12 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker1").value = 本季度第一天
                 e.Form.Controls("DateTimePicker2").value = 本季度第一天.AddMonths(3).AddDays(-1)
             Case "上季度"
-                Dim 上季度第一天 As Date = New Date(Date.Today.Year, ((Date.Today.Month - 1) \ 3) * 3 + 1, 1)
+                Dim 本季度第一天 As Date = New Date(Date.Today.Year, ((Date.Today.Month - 1) \ 3) * 3 + 1, 1)
                 ' The previous quarter runs from three months before this quarter's start to the
                 ' day before that start.
-                e.Form.Controls("DateTimePicker1").value = 上季度第一天.AddMonths(-3)
-                e.Form.Controls("DateTimePicker2").value = 上季度第一天.AddMonths(0).AddDays(-1)
+                e.Form.Controls("DateTimePicker1").value = 本季度第一天.AddMonths(-3)
+                e.Form.Controls("DateTimePicker2").value = 本季度第一天.AddMonths(0).AddDays(-1)
             Case "近季度"
-                Dim 季度第一天 As Date = New Date(Date.Today.Year, ((Date.Today.Month - 1) \ 3) * 3 + 1, 1)
                 ' Three months back up to today, not a calendar quarter.
                 e.Form.Controls("DateTimePicker1").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker2").value = Date.Today
