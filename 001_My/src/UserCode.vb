@@ -7,15 +7,15 @@ Public Module UserCode
         Dim Table2_name = "采购订单_Table2" '第2个采购订单的父子窗体对应的表名
 
         '是否包含单据编号
-        Dim danjubianhao As Integer
+        Dim hasBillNo As Integer
         If DataTables(Table1_name).DataCols.Contains("单据编号") AndAlso DataTables(Table2_name).DataCols.Contains("单据编号") Then
-            danjubianhao = 1
+            hasBillNo = 1
         Else
-            danjubianhao = 0
+            hasBillNo = 0
         End If
 
         '是否工程项目模式
-        If danjubianhao = 0 OrElse (Not Forms("采购订单").Controls("RadioButton1").checked) Then Exit Sub
+        If hasBillNo = 0 OrElse (Not Forms("采购订单").Controls("RadioButton1").checked) Then Exit Sub
 
         Dim dr As Row
         dr = e.Table.Current '获取当前行
