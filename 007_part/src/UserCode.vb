@@ -24,7 +24,7 @@ Public Module UserCode
                 Dim row As Foxtable.DataRow
                 ' Single quotes are doubled so a product line containing an apostrophe cannot
                 ' break the filter expression.
-                row = DataTables("金蝶云产品线对照表").Find("产品线 = " & "'" & Replace(CStr(e.DataRow("产品线")), "'", "''") & "'", "", 0)
+                row = DataTables("金蝶云产品线对照表").Find("产品线 = " & "'" & Replace(e.DataRow("产品线"), "'", "''") & "'", "", 0)
                 If row IsNot Nothing Then
                     e.DataRow("分组代码") = row("金蝶云产品前缀")
                 Else
