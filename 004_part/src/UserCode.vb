@@ -272,8 +272,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker1").value = z.AddMonths(-3)
                 e.Form.Controls("DateTimePicker2").value = z.AddMonths(0).AddDays(-1)
             Case "近季度"
-                Dim z As Date = Date.Today
-                z = New DateTime(z.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 ' Rolling window from today minus three months to today. AddMonths keeps the day
                 ' number but clamps it to the target month's length. On day 31, if the month three
                 ' back has 30 days, the start is its day 30.
@@ -506,8 +504,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker3").value = z.AddMonths(-3)
                 e.Form.Controls("DateTimePicker4").value = z.AddMonths(0).AddDays(-1)
             Case "近季度"
-                Dim z As Date = Date.Today
-                z = New DateTime(z.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 e.Form.Controls("DateTimePicker3").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker4").value = Date.Today
             Case "本年度"
@@ -551,7 +547,7 @@ Public Module UserCode
     Sub Ajxwl33XA64GaxP6E(ByVal e As Foxtable.ControlEventArgs)
 
         Dim s5, f1, s1, f2, f3 As String
-        Dim d1, d2 As DateTime
+        Dim d2 As DateTime
         Dim time1 As DateTime = DateTime.Now
 
         Dim b5 As String = "销售订单"
@@ -565,8 +561,6 @@ Public Module UserCode
         Dim d4 As DateTime = OO_00oOO.Forms(b5).Controls("DateTimePicker6").value
 
         Dim radio1 As String = "RadioButton5"
-        Dim radio2 As String = "RadioButton6"
-        Dim radioC1 As String = "SplitContainer5"
         Dim radioC2 As String = "SplitContainer6"
         Dim table1 As String = b5 & "_Table5"
         Dim table2 As String = b5 & "_Table6"
@@ -751,8 +745,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker5").value = z.AddMonths(-3)
                 e.Form.Controls("DateTimePicker6").value = z.AddMonths(0).AddDays(-1)
             Case "近季度"
-                Dim z As Date = Date.Today
-                z = New DateTime(z.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 e.Form.Controls("DateTimePicker5").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker6").value = Date.Today
             Case "本年度"
@@ -795,7 +787,7 @@ Public Module UserCode
     ''' </summary>
     Sub Aeh5xqdoRE84Pibr3(ByVal e As Foxtable.ControlEventArgs)
         Dim s5, f1, s1, f2, f3 As String
-        Dim d1, d2 As DateTime
+        Dim d2 As DateTime
         Dim time1 As DateTime = DateTime.Now
 
         Dim b5 As String = "销售订单"
@@ -807,8 +799,6 @@ Public Module UserCode
         Dim d4 As DateTime = OO_00oOO.Forms(b5).Controls("DateTimePicker8").value
 
         Dim radio1 As String = "RadioButton7"
-        Dim radio2 As String = "RadioButton8"
-        Dim radioC1 As String = "SplitContainer7"
         Dim radioC2 As String = "SplitContainer8"
         Dim table1 As String = b5 & "_Table7"
         Dim table2 As String = b5 & "_Table8"
@@ -975,8 +965,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker7").value = z.AddMonths(-3)
                 e.Form.Controls("DateTimePicker8").value = z.AddMonths(0).AddDays(-1)
             Case "近季度"
-                Dim z As Date = Date.Today
-                z = New DateTime(z.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 e.Form.Controls("DateTimePicker7").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker8").value = Date.Today
             Case "本年度"
