@@ -109,7 +109,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker2").value = dtm.AddMonths(0).AddDays(-1)
 
             Case "近季度"
-                Dim dtm As DateTime = New DateTime(Date.Today.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 ' This is a rolling three months ending today, not a calendar quarter. AddMonths
                 ' clamps to the month end, so 2024-05-31 starts at 2024-02-29.
                 e.Form.Controls("DateTimePicker1").value = Date.Today.AddMonths(-3)
@@ -326,7 +325,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker4").value = dtm.AddMonths(0).AddDays(-1)
 
             Case "近季度"
-                Dim dtm As DateTime = New DateTime(Date.Today.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 e.Form.Controls("DateTimePicker3").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker4").value = Date.Today
 
@@ -517,7 +515,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker6").value = dtm.AddMonths(0).AddDays(-1)
 
             Case "近季度"
-                Dim dtm As DateTime = New DateTime(Date.Today.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 e.Form.Controls("DateTimePicker5").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker6").value = Date.Today
 
@@ -723,7 +720,6 @@ Public Module UserCode
                 e.Form.Controls("DateTimePicker8").value = dtm.AddMonths(0).AddDays(-1)
 
             Case "近季度"
-                Dim dtm As DateTime = New DateTime(Date.Today.Year, Math.Floor((Date.Today.Month - 1) / 3) * 3 + 1, 1)
                 e.Form.Controls("DateTimePicker7").value = Date.Today.AddMonths(-3)
                 e.Form.Controls("DateTimePicker8").value = Date.Today
 
