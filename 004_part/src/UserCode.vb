@@ -49,41 +49,41 @@ Public Module UserCode
         ' Timing starts before any control is read, so the seconds shown at the end cover both web
         ' reads and all grid setup.
         Dim time1 As DateTime = DateTime.Now
-        Dim a As String = OO_00oOO.Forms("销售订单").Controls("ComboBox1").value
-        OO_00oOO.Forms("销售订单").Controls("Label10").text = "正在读取【" & a & "】销售订单,请稍等..."
+        Dim account As String = OO_00oOO.Forms("销售订单").Controls("ComboBox1").value
+        OO_00oOO.Forms("销售订单").Controls("Label10").text = "正在读取【" & account & "】销售订单,请稍等..."
         ' Lets the form repaint the status text before the blocking web reads start.
         Application.DoEvents()
-        Dim b As String
-        b = OO_00oOO.Forms("销售订单").Controls("ComboBox2").value
+        Dim period As String
+        period = OO_00oOO.Forms("销售订单").Controls("ComboBox2").value
 
 
-        Dim c As String
+        Dim filter As String
         ' Only 某天 uses a single date and 全部 (both pickers empty) no date at all. Every other
         ' choice filters inclusively from DateTimePicker1 to DateTimePicker2. The picker values
         ' are joined in as text, so the date format is whatever their string form gives.
-        If b = "某天" Then
+        If period = "某天" Then
 
-            c = "  FDate= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker1").value & "'  "
-        ElseIf b = "全部" Then
-            c = "  1=1  "
+            filter = "  FDate= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker1").value & "'  "
+        ElseIf period = "全部" Then
+            filter = "  1=1  "
         Else
-            c = "  FDate>= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker1").value & "' and FDate <= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker2").value & "'   "
+            filter = "  FDate>= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker1").value & "' and FDate <= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker2").value & "'   "
         End If
 
 
         ' Both reads get this sales-org condition, so only orgs whose name contains the fixed text
         ' are returned.
-        c = c & " and FSaleOrgId.fname like '%telretra%'  "
+        filter = filter & " and FSaleOrgId.fname like '%telretra%'  "
 
         ' The filter text is built first, but nothing is read when no account is chosen.
-        If a = "" Then
+        If account = "" Then
             MessageBox.Show("请先选择金蝶云账号,谢谢!")
         Else
 
             ' The chosen name must match a ztmc row in K3CloudZT. That row's K3CloudZTID,
             ' K3CloudUSERNAME and K3CloudMM are passed to both reads below. With no match, the
             ' account error message is shown instead.
-            Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & a & "'")
+            Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & account & "'")
 
 
             If dr Is Nothing = False Then
@@ -117,7 +117,7 @@ Public Module UserCode
                     f3 = f3 & ",C,C,C,C,C,C,C,C,C,C,C,C,C"
                     f3 = f3 & ",B,B,B,C"
 
-                    s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, c)
+                    s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, filter)
                     OO_00oOO.Functions.Execute("WEBAPI_analyze", "销售订单_Table1", f2, f3, s1)
                     OO_00oOO.Tables("销售订单_Table1").SetColVisibleWidth("单据编号|80|日期|80|客户|80|采购订单号|90|销售合同号|80|价税合计|80|事业部|80|产品线|80|办事处|80|销售员|90|销售类型|80|项目订单号|80|项目名称|80|流程单据编号|80|采购部门|80|销售部门|80|备注|80|创建人|90|审核人|90|审核人ID|90")
                     OO_00oOO.DataTables("销售订单_Table1").DataCols("价税合计").SetFormat("#,##0.00")
@@ -150,7 +150,7 @@ Public Module UserCode
                 f3 = f3 & ",C,C,C,C,B,B,C,I,B,B,B,C,C,B,C,I,C,C,C,C,C"
                 f3 = f3 & ",B,B,B,B,B,I,B,I"
 
-                s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, c)
+                s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, filter)
                 OO_00oOO.Functions.Execute("WEBAPI_analyze", "销售订单_Table2", f2, f3, s1)
 
 
@@ -323,33 +323,33 @@ Public Module UserCode
 
 
         Dim time1 As DateTime = DateTime.Now
-        Dim a As String = OO_00oOO.Forms("销售订单").Controls("ComboBox3").value
-        OO_00oOO.Forms("销售订单").Controls("Label10").text = "正在读取【" & a & "】出库单,请稍等..."
+        Dim account As String = OO_00oOO.Forms("销售订单").Controls("ComboBox3").value
+        OO_00oOO.Forms("销售订单").Controls("Label10").text = "正在读取【" & account & "】出库单,请稍等..."
         Application.DoEvents()
-        Dim b As String
-        b = OO_00oOO.Forms("销售订单").Controls("ComboBox4").value
+        Dim period As String
+        period = OO_00oOO.Forms("销售订单").Controls("ComboBox4").value
 
 
-        Dim c As String
+        Dim filter As String
         ' Same date rule as the sales order load, using DateTimePicker3 and DateTimePicker4.
-        If b = "某天" Then
+        If period = "某天" Then
 
-            c = "  FDate= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker3").value & "'  "
-        ElseIf b = "全部" Then
-            c = "  1=1  "
+            filter = "  FDate= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker3").value & "'  "
+        ElseIf period = "全部" Then
+            filter = "  1=1  "
         Else
-            c = "  FDate>= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker3").value & "' and FDate <= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker4").value & "'   "
+            filter = "  FDate>= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker3").value & "' and FDate <= '" & OO_00oOO.Forms("销售订单").Controls("DateTimePicker4").value & "'   "
         End If
 
 
         ' Both reads get the same sales-org condition as sales orders.
-        c = c & " and FSaleOrgId.FNAME like '%telretra%'  "
+        filter = filter & " and FSaleOrgId.FNAME like '%telretra%'  "
 
-        If a = "" Then
+        If account = "" Then
             MessageBox.Show("请先选择金蝶云账号,谢谢!")
         Else
 
-            Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & a & "'")
+            Dim dr As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & account & "'")
 
 
             If dr Is Nothing = False Then
@@ -374,7 +374,7 @@ Public Module UserCode
                     ' One type code per entry in f2, in the same order.
                     f3 = "C,C,C,D,C,C,C,C,C,C,C,D,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,C,B,B,B"
 
-                    s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, c)
+                    s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, filter)
                     OO_00oOO.Functions.Execute("WEBAPI_analyze", "销售订单_Table3", f2, f3, s1)
                     OO_00oOO.Tables("销售订单_Table3").SetColVisibleWidth("单据编号|80|日期|80|客户|80|销售合同号|80|单据价税合计|80|事业部|80|产品线|80|办事处|80|销售员|90|销售类型|80|项目订单号|80|项目名称|80|收货人|90|电话|90|交货地点|90|采购订单号|90|流程单据编号|80|采购部门|80|销售部门|80|创建日期|80|创建人|80|备注|80")
                     OO_00oOO.DataTables("销售订单_Table3").DataCols("单据价税合计").SetFormat("#,##0.00")
@@ -405,15 +405,15 @@ Public Module UserCode
 
                 f3 = f3 & ",I,C,C,C,I,C,C,C,I,I,B,I,B,B,B,B,B,B,B,B,B"
 
-                ' This condition is appended after the header read has already used c, so it
+                ' This condition is appended after the header read has already used filter, so it
                 ' narrows only the line table. With CheckBox1 ticked, Table3 can list bills that
                 ' have no rows in Table4.
                 If (e.Form.Controls("CheckBox1").checked) = True Then
-                    c = c & "  and  FStockID.FNAME  like '%暂估%' "
+                    filter = filter & "  and  FStockID.FNAME  like '%暂估%' "
                 End If
 
 
-                s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, c)
+                s1 = OO_00oOO.Functions.Execute("WEBAPI_read", dr("K3CloudZTID"), dr("K3CloudUSERNAME"), dr("K3CloudMM"), s5, f1, filter)
                 OO_00oOO.Functions.Execute("WEBAPI_analyze", "销售订单_Table4", f2, f3, s1)
 
                 ' Same mode split as sales orders: a filtered line grid under the header grid, or
@@ -553,8 +553,8 @@ Public Module UserCode
         Dim b5 As String = "销售订单"
         Dim b6 As String = "应收单"
 
-        Dim b2 As String = OO_00oOO.Forms(b5).Controls("ComboBox5").value
-        Dim b3 As String = OO_00oOO.Forms(b5).Controls("ComboBox6").value
+        Dim account As String = OO_00oOO.Forms(b5).Controls("ComboBox5").value
+        Dim period As String = OO_00oOO.Forms(b5).Controls("ComboBox6").value
         ' d3 and d4 are typed DateTime. The filter therefore gets VB's date-to-string form of
         ' them, not the picker value joined in directly as in the first two loaders.
         Dim d3 As DateTime = OO_00oOO.Forms(b5).Controls("DateTimePicker5").value
@@ -565,12 +565,12 @@ Public Module UserCode
         Dim table1 As String = b5 & "_Table5"
         Dim table2 As String = b5 & "_Table6"
 
-        OO_00oOO.Forms(b5).Controls("Label10").text = "正在读取【" & b2 & "】" & b6 & ",请稍等..."
+        OO_00oOO.Forms(b5).Controls("Label10").text = "正在读取【" & account & "】" & b6 & ",请稍等..."
         Application.DoEvents()
         Dim strF As String
-        If b3 = "某天" Then
+        If period = "某天" Then
             strF = "  FDate= '" & d3 & "'  "
-        ElseIf b3 = "全部" Then
+        ElseIf period = "全部" Then
             strF = "  1=1  "
         Else
             strF = "  FDate>= '" & d3 & "' and FDate <= '" & d4 & "'   "
@@ -581,11 +581,11 @@ Public Module UserCode
         strF = strF & " and FSALEORGID.FNAME  like '%telretra%'  "
 
 
-        If b2 = "" Then
+        If account = "" Then
             MessageBox.Show("请先选择金蝶云账号,谢谢!")
         Else
 
-            Dim r1 As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & b2 & "'")
+            Dim r1 As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & account & "'")
 
 
             If r1 Is Nothing = False Then
@@ -793,8 +793,8 @@ Public Module UserCode
         Dim b5 As String = "销售订单"
         Dim b6 As String = "收款单"
 
-        Dim b2 As String = OO_00oOO.Forms(b5).Controls("ComboBox7").value
-        Dim b3 As String = OO_00oOO.Forms(b5).Controls("ComboBox8").value
+        Dim account As String = OO_00oOO.Forms(b5).Controls("ComboBox7").value
+        Dim period As String = OO_00oOO.Forms(b5).Controls("ComboBox8").value
         Dim d3 As DateTime = OO_00oOO.Forms(b5).Controls("DateTimePicker7").value
         Dim d4 As DateTime = OO_00oOO.Forms(b5).Controls("DateTimePicker8").value
 
@@ -803,13 +803,13 @@ Public Module UserCode
         Dim table1 As String = b5 & "_Table7"
         Dim table2 As String = b5 & "_Table8"
 
-        OO_00oOO.Forms(b5).Controls("Label10").text = "正在读取【" & b2 & "】" & b6 & ",请稍等..."
+        OO_00oOO.Forms(b5).Controls("Label10").text = "正在读取【" & account & "】" & b6 & ",请稍等..."
         Application.DoEvents()
         ' Same DateTime-to-text date rule as receivables.
         Dim strF As String
-        If b3 = "某天" Then
+        If period = "某天" Then
             strF = "  FDate= '" & d3 & "'  "
-        ElseIf b3 = "全部" Then
+        ElseIf period = "全部" Then
             strF = "  1=1  "
         Else
             strF = "  FDate>= '" & d3 & "' and FDate <= '" & d4 & "'   "
@@ -818,11 +818,11 @@ Public Module UserCode
 
         ' No sales-org condition is added here, unlike the other three loaders. Receipts of every
         ' org in the date range are read.
-        If b2 = "" Then
+        If account = "" Then
             MessageBox.Show("请先选择金蝶云账号,谢谢!")
         Else
 
-            Dim r1 As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & b2 & "'")
+            Dim r1 As Foxtable.DataRow = OO_00oOO.DataTables("K3CloudZT").Find("ztmc='" & account & "'")
 
             If r1 Is Nothing = False Then
 
