@@ -65,8 +65,8 @@ Public Class FunctionTests
     <Fact>
     Public Sub SampleSaleOrderIsSavedSubmittedAndAudited()
         Dim lines = Written(Sub() Functions.Execute("ACLPNly8MyI1ZEbil")).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
-        For Each step1 In {"销售订单保存成功返回:", "销售订单提交成功返回:", "销售订单审核成功返回:"}
-            Assert.True(Succeeded(lines.Single(Function(l) l.StartsWith(step1)).Substring(step1.Length)), step1)
+        For Each prefix In {"销售订单保存成功返回:", "销售订单提交成功返回:", "销售订单审核成功返回:"}
+            Assert.True(Succeeded(lines.Single(Function(l) l.StartsWith(prefix)).Substring(prefix.Length)), prefix)
         Next
         Ui(Sub()
                Dim order = Query("SAL_SaleOrder", "FDocumentStatus,FCustId.FNumber,FNote,FMaterialId.FNumber,FQty,FTaxPrice", "FCustId.FNumber = '21201231001'")

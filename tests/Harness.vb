@@ -31,12 +31,12 @@ Public Module Harness
     ''' <summary>Runs action on the UI thread and returns what it wrote to Output.</summary>
     Public Function Written(action As Action) As String
         Dim output As New StringWriter()
-        Dim console0 = Console.Out
+        Dim consoleOut = Console.Out
         Console.SetOut(output)
         Try
             Ui(action)
         Finally
-            Console.SetOut(console0)
+            Console.SetOut(consoleOut)
         End Try
         Return output.ToString()
     End Function
