@@ -25,11 +25,11 @@ Partial Public Module UserCode
         Dim tableid As String
         Dim srow As DataRow
         Dim types As String
-        Dim rowtext As String
+        Dim parseTimeText As String
         Dim resultstr As String
         Dim time1 As Date
         Dim time2 As Date
-        Dim conumts_timestr As String
+        Dim readTimeText As String
         Dim captions As String
 
         Dim At1 As String = Forms("WEBAPI测试窗口").Controls("TextBox1").value
@@ -284,16 +284,16 @@ Partial Public Module UserCode
                 ' time2 marks the end of the read, so parse time excludes it. For example, a read
                 ' ending 2.4 s after start and a parse ending at 3.1 s show 解析耗时 0.7 and 总耗时 3.1.
                 time2 = time1
-                conumts_timestr = "WEBAPI测试展示 WEBAPI读取记录 耗时:" & (time1 - beginTime).TotalSeconds & "秒"
-                Forms("WEBAPI测试窗口").Controls("Label1").text = conumts_timestr
+                readTimeText = "WEBAPI测试展示 WEBAPI读取记录 耗时:" & (time1 - beginTime).TotalSeconds & "秒"
+                Forms("WEBAPI测试窗口").Controls("Label1").text = readTimeText
                 ' Shows the read timing before parsing blocks the UI.
                 Application.DoEvents()
                 ' Fills WEBAPI测试窗口_Table1 using the captions and type letters chosen in the Select
                 ' Case.
                 Functions.Execute("WEBAPI_analyze", "WEBAPI测试窗口_Table1", captions, types, resultstr)
                 time1 = Date.Now
-                rowtext = ",解析耗时:" & (time1 - time2).TotalSeconds & "秒"
-                Forms("WEBAPI测试窗口").Controls("Label1").text = conumts_timestr & rowtext & ",总耗时:" & (time1 - beginTime).TotalSeconds & "秒"
+                parseTimeText = ",解析耗时:" & (time1 - time2).TotalSeconds & "秒"
+                Forms("WEBAPI测试窗口").Controls("Label1").text = readTimeText & parseTimeText & ",总耗时:" & (time1 - beginTime).TotalSeconds & "秒"
             Else
                 MessageBox.Show("帐套选择有误,请重选.如有疑问请和系统管理员联系!")
             End If
